@@ -35,7 +35,7 @@ Public Class DatanormTests
     <Fact>
     Public Sub Datanorm4_JedeSatzartLandetInIhrerTabelle()
         Einlesen("datanorm4.txt", True)
-        For Each T In {"DataHauptSatz_1", "DataHauptSatz_2", "DataDimension", "DataLeistungArbeit", "DataRabatt",
+        For Each T In {"DataHauptSatz_1", "DataHauptSatz_2", "DataDimension", "DataRabatt",
                        "DataHauptWarenGruppe", "DataWarenGruppe", "DataStaffelRohZuAbschlag_2", "DataSetSatz"}
             Assert.Equal(1, Anzahl(T))
         Next
@@ -43,17 +43,17 @@ Public Class DatanormTests
         Dim A As Object() = Abfrage("SELECT KurzText2, Preis FROM DataHauptSatz_1")(0)
         Assert.Equal("Länge 5 m", A(0))
         Assert.Equal(123.45, A(1))
-        Assert.Equal(15.0, Abfrage("SELECT Zeit FROM DataLeistungArbeit")(0)(0))
+        Assert.Equal({15.0, 2.5}, Abfrage("SELECT Zeit FROM DataLeistungArbeit ORDER BY ArtikelNummer").Select(Function(Z) CDbl(Z(0))))
         Dim P = Abfrage("SELECT ArtikelNummer, Preis_1 FROM DataPreisAenderung ORDER BY ArtikelNummer")
-        Assert.Equal({"1001", "1002", "1003"}, P.Select(Function(Z) CStr(Z(0))))
-        Assert.Equal({123.45, 200.0, 300.5}, P.Select(Function(Z) CDbl(Z(1))))
+        Assert.Equal({"1001", "1002", "1003", "1004"}, P.Select(Function(Z) CStr(Z(0))))
+        Assert.Equal({123.45, 200.0, 300.5, 50.0}, P.Select(Function(Z) CDbl(Z(1))))
         Dim Log = Abfrage("SELECT ZeilenNr, SatzArt, Beschreibung FROM Datanorm_Fehler")
         Assert.Equal(3, Log.Count)
         Assert.StartsWith("Starte einlesen", CStr(Log(0)(2)))
         Assert.Equal({8, "C"}, {Log(1)(0), Log(1)(1)})
         Assert.Contains("TERMIN-1", CStr(Log(1)(2)))
-        Assert.StartsWith("15 Zeilen in", CStr(Log(2)(2)))
-        Assert.Contains("P-Sätze: 1 Zeilen eingelesen.", CStr(Log(2)(2)))
+        Assert.StartsWith("17 Zeilen in", CStr(Log(2)(2)))
+        Assert.Contains("P-Sätze: 2 Zeilen eingelesen.", CStr(Log(2)(2)))
     End Sub
 
     <Fact>
@@ -79,7 +79,7 @@ Public Class DatanormTests
         Assert.Equal(2, Anzahl("DataHauptSatz_1"))
         Einlesen("datanorm4.txt", True)
         Assert.Equal(1, Anzahl("DataHauptSatz_1"))
-        Assert.Equal(3, Anzahl("DataPreisAenderung"))
+        Assert.Equal(4, Anzahl("DataPreisAenderung"))
         Assert.Equal(3, Anzahl("Datanorm_Fehler"))
     End Sub
 

@@ -3,7 +3,7 @@
 # makes a certificate for both names where Mono's HttpListener takes it for port 443, and puts it
 # into the system's and Mono's trusted stores. Run as root; running it again does no harm.
 set -euo pipefail
-dir="$HOME/.config/.mono/httplistener"
+dir="${XDG_CONFIG_HOME:-$HOME/.config}/.mono/httplistener"
 if [ ! -f "$dir/443.cer" ] || [ ! -f "$dir/443.pvk" ]; then
   mkdir -p "$dir"
   tmp=$(mktemp -d)
