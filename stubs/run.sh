@@ -1,10 +1,10 @@
 #!/usr/bin/env bash
-# Builds every project, starts the stand-ins (stubs/SqlServer on 127.0.0.1:1433 with a new
+# Builds the stand-ins and the example, starts the stand-ins (stubs/SqlServer on 127.0.0.1:1433 with a new
 # stubs/SqlServer/datanorm.db, stubs/SmsGateway on https://sms.example and https://sqlhost.example),
 # runs the command given, then stops the stand-ins. Run as root (port 443, /etc/hosts, certificates).
 set -u
 cd "$(dirname "$0")/.."
-for p in stubs/SqlServer stubs/SmsGateway example tests; do
+for p in stubs/SqlServer stubs/SmsGateway example; do
   dotnet build --nologo -v q "$p" >/dev/null || { dotnet build --nologo -v q "$p"; exit 1; }
 done
 bash stubs/SmsGateway/setup.sh || exit 1
