@@ -82,7 +82,7 @@ Public Class Datanorm
             ElseIf BBB = "050" Then
                 m_DatanormVersion = 5
                 ' Version 5 is only logged; later lines match neither the version 4 nor the
-                ' version 3 branch below.
+                ' version 3 branch below and are logged as unknown record types.
                 m_Datanorm_Log.Insert(SatzNr, "V", 0, "Datanorm 5 ist noch nicht implementiert.", m_Zeile)
             End If
             m_AnzZeilen = m_AnzZeilen + 1
@@ -135,14 +135,14 @@ Public Class Datanorm
             Case "K"
             Case "C"
                 m_Leistung.EinlesenFelderV30(SatzNr, AnzFelder, Felder)
-                ' Only ARBEIT-1 records are stored; TERMIN-1 is logged and skipped.
+                ' Only ARBEIT-1 records are stored; TERMIN-1 and any other kind are logged and skipped.
                 Select Case Felder(3)
                     Case "ARBEIT-1"
                         m_Leistung.Insert(SatzNr, AnzFelder, Felder)
                     Case "TERMIN-1"
                         m_Datanorm_Log.Insert(SatzNr, "C", 0, "Leistungssatz C TERMIN-1 wird ignoriert", m_Zeile)
                     Case Else
-                        Stop
+                        m_Datanorm_Log.Insert(SatzNr, "C", 0, "Leistungssatz C " & Felder(3) & " wird ignoriert", m_Zeile)
                 End Select
             Case "P"
                 m_Preis.EinlesenFelderV30(SatzNr, AnzFelder, Felder)
@@ -161,19 +161,19 @@ Public Class Datanorm
                 End If
             Case "Z"
                 m_DataStaffelRohZuAbschlag_2.EinlesenFelderV30(SatzNr, AnzFelder, Felder)
-                ' Only Z records with Felder(5) = "4" are stored.
+                ' Only Z records with Felder(5) = "4" are stored; the others are logged and skipped.
                 Select Case Felder(5)
                     Case "4"
                         m_DataStaffelRohZuAbschlag_2.Insert(SatzNr, AnzFelder, Felder)
 
                     Case Else
-                        Stop
+                        m_Datanorm_Log.Insert(SatzNr, "Z", 0, "Z-Satz mit BearbeitungsMerker " & Felder(5) & " wird ignoriert", m_Zeile)
                 End Select
             Case "J"
                 m_DataSet.EinlesenFelderV30(SatzNr, AnzFelder, Felder)
                 m_DataSet.Insert(SatzNr, AnzFelder, Felder)
             Case Else
-                Stop
+                m_Datanorm_Log.Insert(SatzNr, Left(m_Zeile, 1), 4, "Unbekannte Satzart '" & Felder(1) & "', Zeile wird ignoriert", m_Zeile)
         End Select
     End Sub
     Private Sub Close()
@@ -218,7 +218,7 @@ Public Class Datanorm
         m_DataSet.Open(Me)
         Dim T3 As Date = Date.Now
 
-        Dim SD As New StreamReader(DateiName, Encoding.GetEncoding(1252))
+        Using SD As New StreamReader(DateiName, Encoding.GetEncoding(1252))
         Dim i As Integer = 1
         Do Until SD.EndOfStream
             m_Zeile = SD.ReadLine
@@ -226,7 +226,7 @@ Public Class Datanorm
             Me.Insert(i)
             i = i + 1
         Loop
-        SD.Close()
+        End Using
 
         Dim T4 As Date = Date.Now
         Dim T2 As TimeSpan = T4 - T3
@@ -279,6 +279,7 @@ Public Class Datanorm
         Private m_cmd As New SqlCommand
         Public Sub Open(ByVal DN As Datanorm)
             m_cmd.Connection = DN.m_conn
+            m_cmd.Parameters.Clear()
             If DN.Truncate Then
                 m_cmd.CommandText = "TRUNCATE TABLE Datanorm_Fehler"
                 m_cmd.ExecuteNonQuery()
@@ -320,6 +321,7 @@ Public Class Datanorm
         Public Sub Open(ByVal DN As Datanorm, ByVal SatzID As Integer, ByVal SatzName As String)
             m_AnzFehler = 0
             m_AnzZeilen = 0
+            m_cmd.Parameters.Clear()
 
             m_Datanorm = DN
             m_SatzName = SatzName
@@ -383,7 +385,12 @@ Public Class Datanorm
                 ' Empty fields skip all checks and are written as NULL.
                 If tmp > 0 Then
                     If tmp > S.Länge Then
-                        Stop
+                        With m_Datanorm
+                            .m_AnzFehler = .m_AnzFehler + 1
+                        End With
+                        m_AnzFehler = m_AnzFehler + 1
+                        Dim Msg As String = "Feld " & i & " (" & S.Bezeichnung & ") ist länger als " & S.Länge & " Zeichen: '" & Felder(i) & "'"
+                        m_Datanorm.m_Datanorm_Log.Insert(SatzNr, Felder(1), 3, Msg, m_Datanorm.m_Zeile)
                     End If
                     Select Case S.DatenTyp
                         Case 1

@@ -69,7 +69,7 @@ Public Class DatanormTests
     Public Sub CheckOnly_ProtokolliertFehlerOhneDatenzeilen()
         Einlesen("fehler4.txt", True, True)
         Assert.Equal(0, Anzahl("DataHauptSatz_1"))
-        Assert.Equal({1, 2}, Abfrage("SELECT FehlerNr FROM Datanorm_Fehler WHERE FehlerNr > 0").Select(Function(Z) CInt(Z(0))))
+        Assert.Equal({1, 2, 3, 4, 4}, Abfrage("SELECT FehlerNr FROM Datanorm_Fehler WHERE FehlerNr > 0").Select(Function(Z) CInt(Z(0))))
     End Sub
 
     <Fact>
@@ -84,17 +84,24 @@ Public Class DatanormTests
     End Sub
 
     <Fact>
-    Public Sub Fehler_FeldanzahlNichtNumerischUndDatanorm5()
+    Public Sub Fehler_WerdenProtokolliertUndDasEinlesenGehtWeiter()
         Einlesen("fehler4.txt", True)
         Dim Log = Abfrage("SELECT ZeilenNr, FehlerNr, Beschreibung FROM Datanorm_Fehler WHERE FehlerNr > 0")
         Assert.Equal({2, 1}, {CInt(Log(0)(0)), CInt(Log(0)(1))})
         Assert.Equal({3, 2}, {CInt(Log(1)(0)), CInt(Log(1)(1))})
         Assert.Contains("(Preis) ist nicht numerisch: '12x45'", CStr(Log(1)(2)))
+        ' A field longer than its layout width, an unknown record letter and an empty line.
+        Assert.Equal({4, 3, 5, 4, 6, 4}, Log.Skip(2).SelectMany(Function(Z) {CInt(Z(0)), CInt(Z(1))}))
+        Assert.Contains("(RabattGruppe) ist länger als 4 Zeichen: 'RG12345'", CStr(Log(2)(2)))
+        ' C and Z records of kinds that are not stored are logged and skipped.
+        Assert.Equal({7, 8}, Abfrage("SELECT ZeilenNr FROM Datanorm_Fehler WHERE FehlerNr = 0 AND ZeilenNr > 0").Select(Function(Z) CInt(Z(0))))
+        Assert.Equal(0, Anzahl("DataLeistungArbeit") + Anzahl("DataStaffelRohZuAbschlag_2"))
         Assert.Equal({"2002", DBNull.Value, "RG1"}, Abfrage("SELECT Artikelnummer, Preis, RabattGruppe FROM DataHauptSatz_1")(0))
         Assert.Equal(1, Anzahl("DataHauptSatz_1"))
 
         Einlesen("datanorm5.txt", True)
         Assert.Equal({"V"}, Abfrage("SELECT SatzArt FROM Datanorm_Fehler WHERE ZeilenNr = 1").Select(Function(Z) CStr(Z(0))))
+        Assert.Equal({4}, Abfrage("SELECT FehlerNr FROM Datanorm_Fehler WHERE ZeilenNr = 2").Select(Function(Z) CInt(Z(0))))
         Assert.Equal(0, Anzahl("DataHauptSatz_1"))
     End Sub
 
