@@ -18,10 +18,8 @@ Public Class Datanorm
     End Sub
     Private Sub New(ByVal myConnSt As String)
         MyBase.New()
-        Dim Conn As New SqlConnection
-        Conn.ConnectionString = myConnSt
-        Conn.Open()
-        m_conn = Conn
+        m_conn = New SqlConnection(myConnSt)
+        m_conn.Open()
         ' Start time for the summary in Close; it includes any time between construction and
         ' Einlesen.
         m_StartZeit = Date.Now
@@ -75,11 +73,9 @@ Public Class Datanorm
         ' The header is counted but not stored.
         If SatzNr = 1 Then
             m_DatanormVersion = 3
-            Dim AAA As String = Mid(m_Zeile, 124, 2)
-            Dim BBB As String = Mid(m_Zeile, 3, 3)
-            If AAA = "04" Then
+            If Mid(m_Zeile, 124, 2) = "04" Then
                 m_DatanormVersion = 4
-            ElseIf BBB = "050" Then
+            ElseIf Mid(m_Zeile, 3, 3) = "050" Then
                 m_DatanormVersion = 5
                 ' Version 5 is only logged; later lines match neither the version 4 nor the
                 ' version 3 branch below and are logged as unknown record types.
@@ -216,24 +212,18 @@ Public Class Datanorm
         m_DataWarenGruppe.Open(Me)
         m_DataStaffelRohZuAbschlag_2.Open(Me)
         m_DataSet.Open(Me)
-        Dim T3 As Date = Date.Now
 
         Using SD As New StreamReader(DateiName, Encoding.GetEncoding(1252))
-        Dim i As Integer = 1
-        Do Until SD.EndOfStream
-            m_Zeile = SD.ReadLine
-            DosToWin(m_Zeile)
-            Me.Insert(i)
-            i = i + 1
-        Loop
+            Dim i As Integer = 1
+            Do Until SD.EndOfStream
+                m_Zeile = SD.ReadLine
+                DosToWin(m_Zeile)
+                Me.Insert(i)
+                i = i + 1
+            Loop
         End Using
 
-        Dim T4 As Date = Date.Now
-        Dim T2 As TimeSpan = T4 - T3
-
         Close()
-        Dim T As TimeSpan = Date.Now - T3
-        Dim T1 As TimeSpan = Date.Now - T4
     End Sub
 
     ''' <summary>
@@ -380,11 +370,11 @@ Public Class Datanorm
             Dim i As Integer = 2
             Dim S As Feld
             For Each S In m_Satz
-                Dim tmp As Integer
-                tmp = Felder(i).Length
+                Dim FeldLänge As Integer
+                FeldLänge = Felder(i).Length
                 ' Empty fields skip all checks and are written as NULL.
-                If tmp > 0 Then
-                    If tmp > S.Länge Then
+                If FeldLänge > 0 Then
+                    If FeldLänge > S.Länge Then
                         With m_Datanorm
                             .m_AnzFehler = .m_AnzFehler + 1
                         End With
@@ -395,8 +385,7 @@ Public Class Datanorm
                     Select Case S.DatenTyp
                         Case 1
                         Case 2
-                            If CheckNumerisch(Felder(i), S.Bezeichnung, SatzNr, i, Felder(1)) = False Then
-                            End If
+                            CheckNumerisch(Felder(i), S.Bezeichnung, SatzNr, i, Felder(1))
                         Case 3
                             If CheckNumerisch(Felder(i), S.Bezeichnung, SatzNr, i, Felder(1)) Then
                                 Felder(i) = Convert.ToString(Convert.ToDouble(Felder(i)) / 100)
